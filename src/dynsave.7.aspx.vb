@@ -1,6 +1,6 @@
 Imports System.IO
-Imports Cylaza.Mediware.CAS.Core
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Sysatro.CAS.Domain
 Imports System.Text
 Imports System.Web
 Imports System.Web.UI.WebControls

@@ -40,6 +40,7 @@ Partial Public Class ChecklistSave
             FormMasterData.IncSlno = CInt(paramData("ICNSLNO"))
 
             FormMasterBll.SaveDynTableData(FormTableData, FormMasterData)
+            Return True
 
         Catch ex As Exception
 

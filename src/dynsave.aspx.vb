@@ -1,5 +1,5 @@
-Imports Cylaza.Mediware.CAS.Core
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Sysatro.CAS.Domain
 Imports System.Globalization
 Imports System.Web
 Imports System.Web.UI
@@ -45,7 +45,7 @@ Partial Class ChecklistSave
 
 #Region "Page Events"
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim objICBLL As New Cylaza.Mediware.CAS.Domain.DynBLL
+        Dim objICBLL As New Cylaza.Sysatro.CAS.Domain.DynBLL
         Dim dtUser As New DataTable
         Try
             If Not IsPostBack Then
@@ -85,7 +85,7 @@ Partial Class ChecklistSave
     End Sub
 
     <WebMethod()> Public Shared Function ValidateMandatoryPages(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim objMandBLL As New Cylaza.Mediware.CAS.Domain.MandatoryPageParameterSettingBLL
+        Dim objMandBLL As New Cylaza.Sysatro.CAS.Domain.MandatoryPageParameterSettingBLL
         Dim objGen As New GenFunction
         Try
             Dim ckCode As String = ""
@@ -117,7 +117,7 @@ Partial Class ChecklistSave
     End Sub
 
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSave.Click
-        Dim objICBLL As New Cylaza.Mediware.CAS.Domain.DynBLL
+        Dim objICBLL As New Cylaza.Sysatro.CAS.Domain.DynBLL
         Dim objICDTO As New DynDto
         Dim objICMasterDTO As New DynDto
         Dim IPCheckListEntryDate As DateTime
@@ -126,8 +126,8 @@ Partial Class ChecklistSave
         Dim strValue As New HtmlInputHidden
         Dim strOther As New HtmlInputHidden
         Dim StrOther1 As New HtmlInputHidden
-        Dim l_objICDetailDTO As Cylaza.Mediware.CAS.Core.DynDto
-        Dim objICDetailDto As New List(Of Cylaza.Mediware.CAS.Core.DynDto)
+        Dim l_objICDetailDTO As Cylaza.Sysatro.CAS.Core.DynDto
+        Dim objICDetailDto As New List(Of Cylaza.Sysatro.CAS.Core.DynDto)
 
         Try
             If Me.hdnMandStatus.Value = "FALSE" Then
@@ -179,7 +179,7 @@ Partial Class ChecklistSave
                 strOther = DirectCast(repChecklist.Items(n).FindControl("hdnOther"), HtmlInputHidden)
 
                 If dsSaveValues.Rows(n)("CD_CODE").ToString <> "" Then
-                    l_objICDetailDTO = New Cylaza.Mediware.CAS.Core.DynDto
+                    l_objICDetailDTO = New Cylaza.Sysatro.CAS.Core.DynDto
                     If strValue.Value.Trim = dsSaveValues.Rows(n)("CD_CODE").ToString Then
                         l_objICDetailDTO.IccValue = StrOther1.Value.Trim
                         If dsSaveValues.Rows(n)("CKD_OTHER").ToString = "Y" Then
@@ -194,7 +194,6 @@ Partial Class ChecklistSave
                     l_objICDetailDTO.FormDetValues = dsSaveValues.Rows(n)("CKD_COMBO_ENTRY").ToString
                     l_objICDetailDTO.FormDetOther = dsSaveValues.Rows(n)("CKD_OTHER").ToString
                     l_objICDetailDTO.FormDetOtherCaption = dsSaveValues.Rows(n)("CKD_OTHERCAPTION").ToString
-                    l_objICDetailDTO.FormDetOtherValues = dsSaveValues.Rows(n)("CKD_OTHERVALUE").ToString
                     objICDetailDto.Add(l_objICDetailDTO)
                 End If
             Next
@@ -223,7 +222,7 @@ Partial Class ChecklistSave
         Dim AdmNo As String
         Dim ClickType As String
         Dim i As Integer = 0
-        Dim objSettings As New Cylaza.Mediware.CAS.Domain.SettingsBLL
+        Dim objSettings As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
         formCode = Request.QueryString("FormCode")
 
         PtNo = Request.QueryString("PT_NO")
