@@ -77,7 +77,7 @@ CREATE TABLE op_visits (
 INSERT INTO hospital VALUES ('H01', 'City General Hospital', '12 Harbour Road', 'Block B', 'Muscat', 'Oman', 'info@citygeneral.example');
 INSERT INTO hospital_settings VALUES ('H01', 'C');
 INSERT INTO users VALUES ('U001', 'nurse1', 'Mary Thomas', 'H01'), ('U002', 'doctor1', NULL, 'H01');
-INSERT INTO doctors VALUES ('D001', 'Dr. Ahmed Said', 'MBBS, MD', 'Internal Medicine', 'REG-4521');
+INSERT INTO doctors VALUES ('D001', 'Ahmed Said', 'MBBS, MD', 'Internal Medicine', 'REG-4521');
 
 INSERT INTO patients VALUES
  ('P0001', 'john smith', 'M', DATE '1975-03-14', 'Married', 'Engineer', 'Christian', '96890001111', 'john.smith@example.com',

@@ -287,7 +287,7 @@ INSERT INTO patient_allergies (pt_no, kind, genericname, med_code, allergytype, 
  ('P0001', 'X', NULL, NULL, 'S', 'BEE STING', TRUE);
 
 INSERT INTO patient_insurance VALUES
- ('P0001', 1, 'NextCare TPA', 'Gulf Insurance Co', 'MEM-1001', 'POL-77881', NULL, 10, DATE '2027-12-31'),
+ ('P0001', 1, 'Care Plus TPA', 'Gulf Insurance Co', 'MEM-1001', 'POL-77881', NULL, 10, DATE '2027-12-31'),
  ('P0002', 1, NULL, 'Old Mutual Insurance', 'MEM-2001', 'POL-11111', 5, NULL, DATE '2022-01-31'),
  ('P0002', 2, NULL, 'National Health Insurance', 'MEM-2002', 'POL-22222', 20, NULL, DATE '2028-06-30');
 
