@@ -312,7 +312,7 @@ Partial Public Class ChecklistSave
 
                         End If
                     End If
-                    strHTML = strHTML.Replace("[USERNAME]", Session("UserName"))
+                    strHTML = strHTML.Replace("[USERNAME]", HttpUtility.HtmlEncode(Session("UserName")))
 
                     strHTML = strHTML.Replace("[Doctor Signature]", "<div><img SRC='AjaxRequest.aspx?ReqType=EMR-GetDocSignature&docode=" & System.Web.HttpUtility.HtmlAttributeEncode(System.Web.HttpUtility.UrlEncode(Request("DoCode"))) & "'></div>")
                     Dim dr As DataRow = dtnew.NewRow

@@ -25,6 +25,7 @@ Partial Public Class ChecklistSave
         Dim _bizset As SettingsBLL
         Dim _objHosset As HospitalSettingsDto = New HospitalSettingsDto
         _bizset = New SettingsBLL
+        _objHosset = _bizset.GetHospitalSettings
         Dim _objCri As New Criteria
         Dim _dt As New DataTable
         Dim _Diag As Boolean = False
@@ -401,9 +402,9 @@ Partial Public Class ChecklistSave
 
             _bPreg = False
             _dt = _biz.LoadCompExam(_lOpKey, "5", "", "", "", "", 0)
+            _bPreg = True
+            _sComm += " <table class='TableData' style='width:100%;'>"
             If _dt.Rows.Count > 0 Then
-                _bPreg = True
-                _sComm += " <table class='TableData' style='width:100%;'>"
                 _sComm += "<tr><td  class='PrintSubTitle'>Review of systems</td><td>&nbsp;</td></tr>"
 
             End If

@@ -259,7 +259,7 @@ Partial Class ChecklistSave
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase) & "</article>"
+                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
                         _snodiag = _snodiag + 1
                     End If
@@ -271,7 +271,7 @@ Partial Class ChecklistSave
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase) & "</article>"
+                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
                         _snodiag = _snodiag + 1
                     End If
@@ -284,7 +284,7 @@ Partial Class ChecklistSave
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase) & "</article>"
+                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
                         _snodiag = _snodiag + 1
                     End If
@@ -297,7 +297,7 @@ Partial Class ChecklistSave
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase) & "</article>"
+                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
                         _snodiag = _snodiag + 1
                     End If
@@ -309,7 +309,7 @@ Partial Class ChecklistSave
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase) & "</article>"
+                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
                         _snodiag = _snodiag + 1
                     End If
@@ -526,6 +526,7 @@ Partial Class ChecklistSave
                 Dim _drMedReg As DataRow
                 Dim dValue As Double = 0
                 Dim sAdvice As String = ""
+                _dt = New DataTable
                 If Val(_opNumber) > 0 Then
                     _dt = _medReqBLL.GetMedicineRequest(CStr(_ipConsult.OpnKey), "", False)
                 End If
@@ -549,7 +550,7 @@ Partial Class ChecklistSave
 
                         For Each _drMedReg In _dt.Rows
                             _slNo = _slNo + 1
-
+                            sAdvice = ""
 
                             If Not IsDBNull(_drMedReg("Dosage")) Then
                                 dValue = Val(_drMedReg("Dosage"))
@@ -703,6 +704,7 @@ Partial Class ChecklistSave
 
             _sRounds = ""
             If _sdata.IndexOf("[Progress Notes]") > 0 Then
+                _dt = New DataTable
                 If Val(_opNumber) > 0 Then
                     _dt = _ipVisitedBLL.GetRoundsofDoctor(_ipConsult.OpnKey, _ipConsult.PatientNo, 0, "S", "", "", "", "N")
                 End If
@@ -806,6 +808,7 @@ Partial Class ChecklistSave
             _sRounds = ""
             If _sdata.IndexOf("[Care Plan]") > 0 Then
                 Dim _roundsBll As New IpPatientRoundsBLL
+                _dt = New DataTable
                 If Val(_opNumber) > 0 Then
                     _dt = _ipVisitedBLL.GetRoundsofDoctor(_ipConsult.OpnKey, _ipConsult.PatientNo, 0, "S", "", "", "", "N")
                 End If

@@ -15,7 +15,7 @@ Partial Public Class ChecklistSave
         Dim dynBll As New DynBLL
         Dim objDyn As New DynDto
         Dim dt As New DataTable
-        objDyn.IncSlno = Request("serial")
+        objDyn.IncSlno = CInt(Val(Request("serial")))
         dt = dynBll.GetIpCheckListLogSavePoints(objDyn)
 
         rptrIpCheckListLog.DataSource = dt
@@ -321,7 +321,7 @@ Partial Public Class ChecklistSave
                     End If
                 End If
 
-                sValues = sValues.Replace("[USERNAME]", Session("UserName"))
+                sValues = sValues.Replace("[USERNAME]", HttpUtility.HtmlEncode(Session("UserName")))
                 sValues = sValues.Replace("[Doctor Signature]", "<div><img SRC='AjaxRequest.aspx?ReqType=EMR-GetDocSignature&docode=" & HttpUtility.UrlEncode(Request("DoCode")) & "'></div>")
 
                 Dim dr As DataRow = dtQuestion.NewRow

@@ -149,11 +149,13 @@ Partial Class ChecklistSave
             'Get IP Check List Entry Date
             If txtDate.Value.Trim = "" Then
                 Setalert("Please Select Entry Date")
+                RunScript("$('#btnSave,#btnPrint').removeAttr('disabled');", True)
                 txtDate.Focus()
                 Exit Sub
             Else
                 If objGen.ConvertToDate(txtDate.Value.Trim, IPCheckListEntryDate, "dd/MM/yyyy hh:mm:ss tt") = False Then
                     Setalert("Invalid Entry Date")
+                    RunScript("$('#btnSave,#btnPrint').removeAttr('disabled');", True)
                     txtDate.Focus()
                     Exit Sub
                 End If
@@ -209,6 +211,7 @@ Partial Class ChecklistSave
             Exit Sub
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl & "", ex, "", "")
+            RunScript("$('#btnSave,#btnPrint').removeAttr('disabled');alert('Data Not Saved');", True)
         End Try
     End Sub
 

@@ -82,6 +82,8 @@ Public Class PageTests
         Assert.Matches("id='chkIA043'[^>]*checked|checked='checked' id='chkIA043'", html)
         Assert.Contains("02:30:15 PM", html) ' the save-point log
         Assert.DoesNotContain("value='IA08'", html)
+        Browser.Scalar("INSERT INTO users VALUES ('U009', 'o''brien', 'Sean O''Brien', 'H01') ON CONFLICT DO NOTHING")
+        Assert.Contains("sRealUsName = 'Sean O\u0027Brien'", New Browser(IpForm, "U009").Html)
     End Sub
 
     <Fact>
@@ -93,6 +95,12 @@ Public Class PageTests
             Assert.Contains(expected, html)
         Next
         Assert.DoesNotMatch("\[(Patient#|Ward|Diagnosis|Vital Signs|Nurse Notes|Doctors Orders|Progress Notes|Care Plan|Allergies)\]", html)
+        Browser.Scalar("INSERT INTO patient_allergies (pt_no, kind, allergytype, otherallergy) SELECT 'P0001', 'X', 'O', 'TAPE <ADHESIVE>' " &
+                       "WHERE NOT EXISTS (SELECT 1 FROM patient_allergies WHERE otherallergy = 'TAPE <ADHESIVE>')")
+        html = SummaryPage(New Browser(IpForm & "&Admitdate=" & Date.Today.ToString("dd/MM/yyyy"))) ' no rounds consultation that day
+        Assert.Contains("Ward 3A", html)
+        Assert.Contains("Tape &lt;Adhesive&gt;", html)
+        Assert.DoesNotMatch("\[(Prescription|Vital Signs|Allergies)\]", html)
     End Sub
 
     <Fact>
@@ -106,6 +114,13 @@ Public Class PageTests
         Next
         Assert.DoesNotMatch("\[(Complaints|Prescription|Vital Signs|Appointment Time|Insurance)\]", html)
         Assert.Contains(Locked, New Browser(OpForm.Replace("V0001", "V0002")).Html)
+        Assert.Contains(Locked, New Browser(OpForm.Replace("V0001", "V0002") & "&Serial=").Html)
+        Browser.Scalar("UPDATE hospital_settings SET defaultunitoftemp = 'F'")
+        Try
+            Assert.Contains("38.1<sup> O</sup>F", SummaryPage(New Browser(OpForm)))
+        Finally
+            Browser.Scalar("UPDATE hospital_settings SET defaultunitoftemp = 'C'")
+        End Try
     End Sub
 
     <Fact>
@@ -134,9 +149,14 @@ Public Class PageTests
     <Fact>
     Public Sub SaveRefusesAMissingOrInvalidDateAndAPendingMandatoryForm()
         Dim before = Browser.Scalar("SELECT count(*) FROM checklist_entries")
+        Const Enabled As String = "$('#btnSave,#btnPrint').removeAttr('disabled');"
         Dim page As New Browser(IpForm)
         Assert.Contains("Please Select Entry Date", page.Post(New Dictionary(Of String, String) From {{"btnSave", "Save"}, {"txtDate", ""}}))
+        Assert.Contains(Enabled, page.Html)
         Assert.Contains("Invalid Entry Date", page.Post(New Dictionary(Of String, String) From {{"btnSave", "Save"}, {"txtDate", "31/02/2026 10:00:00 AM"}}))
+        Assert.Contains(Enabled, page.Html)
+        Dim failed = New Browser(IpForm & "&Serial=99999").Post(New Dictionary(Of String, String) From {{"btnSave", "Save"}}) ' no such entry
+        Assert.Contains(Enabled & "alert('Data Not Saved');", failed)
         Dim blocked = New Browser(OpForm).Post(New Dictionary(Of String, String) From {{"btnSave", "Save"}, {"hdnMandStatus", "FALSE"}})
         Assert.DoesNotContain("Data Saved", blocked)
         Assert.Equal(before, Browser.Scalar("SELECT count(*) FROM checklist_entries"))
