@@ -45,7 +45,7 @@ Partial Class ChecklistSave
 
 #Region "Page Events"
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim objICBLL As New Cylaza.Sysatro.CAS.Domain.DynBLL
+        Dim objICBLL As New DynBLL
         Dim dtUser As New DataTable
         Try
             If Not IsPostBack Then
@@ -79,14 +79,12 @@ Partial Class ChecklistSave
                 End If
             End If
         Catch ex As Exception
-            Dim objGenFun As New GenFunction
-            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl & "", ex, "", "")
+            _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl & "", ex, "", "")
         End Try
     End Sub
 
     <WebMethod()> Public Shared Function ValidateMandatoryPages(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim objMandBLL As New Cylaza.Sysatro.CAS.Domain.MandatoryPageParameterSettingBLL
-        Dim objGen As New GenFunction
+        Dim objMandBLL As New MandatoryPageParameterSettingBLL
         Try
             Dim ckCode As String = ""
             Dim ipopNo As String = ""
@@ -117,17 +115,16 @@ Partial Class ChecklistSave
     End Sub
 
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSave.Click
-        Dim objICBLL As New Cylaza.Sysatro.CAS.Domain.DynBLL
+        Dim objICBLL As New DynBLL
         Dim objICDTO As New DynDto
         Dim objICMasterDTO As New DynDto
         Dim IPCheckListEntryDate As DateTime
-        Dim objGen As New GenFunction
         Dim dsSaveValues As New DataTable
-        Dim strValue As New HtmlInputHidden
-        Dim strOther As New HtmlInputHidden
-        Dim StrOther1 As New HtmlInputHidden
-        Dim l_objICDetailDTO As Cylaza.Sysatro.CAS.Core.DynDto
-        Dim objICDetailDto As New List(Of Cylaza.Sysatro.CAS.Core.DynDto)
+        Dim hdnId As HtmlInputHidden
+        Dim hdnOther As HtmlInputHidden
+        Dim hdnValue As HtmlInputHidden
+        Dim l_objICDetailDTO As DynDto
+        Dim objICDetailDtos As New List(Of DynDto)
 
         Try
             If Me.hdnMandStatus.Value = "FALSE" Then
@@ -153,7 +150,7 @@ Partial Class ChecklistSave
                 txtDate.Focus()
                 Exit Sub
             Else
-                If objGen.ConvertToDate(txtDate.Value.Trim, IPCheckListEntryDate, "dd/MM/yyyy hh:mm:ss tt") = False Then
+                If _genFun.ConvertToDate(txtDate.Value.Trim, IPCheckListEntryDate, "dd/MM/yyyy hh:mm:ss tt") = False Then
                     Setalert("Invalid Entry Date")
                     RunScript("$('#btnSave,#btnPrint').removeAttr('disabled');", True)
                     txtDate.Focus()
@@ -176,16 +173,16 @@ Partial Class ChecklistSave
             objICMasterDTO.EntryDate = IPCheckListEntryDate
 
             For n As Integer = 0 To repChecklist.Items.Count - 1
-                strValue = DirectCast(repChecklist.Items(n).FindControl("hdnId"), HtmlInputHidden)
-                StrOther1 = DirectCast(repChecklist.Items(n).FindControl("hdnValue"), HtmlInputHidden)
-                strOther = DirectCast(repChecklist.Items(n).FindControl("hdnOther"), HtmlInputHidden)
+                hdnId = DirectCast(repChecklist.Items(n).FindControl("hdnId"), HtmlInputHidden)
+                hdnValue = DirectCast(repChecklist.Items(n).FindControl("hdnValue"), HtmlInputHidden)
+                hdnOther = DirectCast(repChecklist.Items(n).FindControl("hdnOther"), HtmlInputHidden)
 
                 If dsSaveValues.Rows(n)("CD_CODE").ToString <> "" Then
-                    l_objICDetailDTO = New Cylaza.Sysatro.CAS.Core.DynDto
-                    If strValue.Value.Trim = dsSaveValues.Rows(n)("CD_CODE").ToString Then
-                        l_objICDetailDTO.IccValue = StrOther1.Value.Trim
+                    l_objICDetailDTO = New DynDto
+                    If hdnId.Value.Trim = dsSaveValues.Rows(n)("CD_CODE").ToString Then
+                        l_objICDetailDTO.IccValue = hdnValue.Value.Trim
                         If dsSaveValues.Rows(n)("CKD_OTHER").ToString = "Y" Then
-                            l_objICDetailDTO.FormDetOtherValues = strOther.Value.Trim
+                            l_objICDetailDTO.FormDetOtherValues = hdnOther.Value.Trim
                         End If
                     End If
 
@@ -196,11 +193,11 @@ Partial Class ChecklistSave
                     l_objICDetailDTO.FormDetValues = dsSaveValues.Rows(n)("CKD_COMBO_ENTRY").ToString
                     l_objICDetailDTO.FormDetOther = dsSaveValues.Rows(n)("CKD_OTHER").ToString
                     l_objICDetailDTO.FormDetOtherCaption = dsSaveValues.Rows(n)("CKD_OTHERCAPTION").ToString
-                    objICDetailDto.Add(l_objICDetailDTO)
+                    objICDetailDtos.Add(l_objICDetailDTO)
                 End If
             Next
 
-            ViewState("ICN_SLNO") = objICBLL.SaveDynamicForm1(objICMasterDTO, objICDetailDto)
+            ViewState("ICN_SLNO") = objICBLL.SaveDynamicForm1(objICMasterDTO, objICDetailDtos)
             hdnIcnslno.Value = CStr(ViewState("ICN_SLNO"))
             FillPatientDetails()
             FillPages()
@@ -220,12 +217,10 @@ Partial Class ChecklistSave
 
     Protected Sub btnDyn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDyn.Click
 
-        Dim objTemp As New DataTable
         Dim IpNo, formCode, PtNo, DoctorCode As String
         Dim AdmNo As String
         Dim ClickType As String
-        Dim i As Integer = 0
-        Dim objSettings As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
+        Dim objSettings As New SettingsBLL
         formCode = Request.QueryString("FormCode")
 
         PtNo = Request.QueryString("PT_NO")
@@ -283,8 +278,8 @@ Partial Class ChecklistSave
         ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & CStr(Rnd(1500)), Script, True)
     End Sub
 
-    Public Function Setalert(ByVal control As String) As Boolean
-        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "Alert" & CStr(Rnd(2000)), "<script language='javascript'>alert('" & control & "');</script>", False)
+    Public Function Setalert(ByVal message As String) As Boolean
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "Alert" & CStr(Rnd(2000)), "<script language='javascript'>alert('" & message & "');</script>", False)
         Return True
     End Function
 #End Region
