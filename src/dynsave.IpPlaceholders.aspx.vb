@@ -13,7 +13,6 @@ Partial Class ChecklistSave
     Inherits System.Web.UI.Page
 
     Private Function getCovertedDataIP(ByVal _sdata As String, ByVal _dtPatDetails As DataTable) As String
-        Dim _genFunc As GenFunction = New GenFunction
         Dim _emrItemBLL As New EMRItemBLL
         Dim _dt As DataTable = New DataTable
         Dim _sb As New StringBuilder
@@ -26,15 +25,14 @@ Partial Class ChecklistSave
         Dim _doctorDto As New DoctorDto
         Dim _docCriteria As New Criteria
         Dim _ipVisitedBLL As New IpPatientRoundsBLL
-        Dim _doctorBll As New DoctorBLL
         Dim _dtdoc As New DataTable
         Dim _procDate As Date
-        Dim _year As String
-        Dim _snodiag As Integer
+        Dim _age As String
+        Dim _allergyNo As Integer
         Dim _slNo As Integer
 
         If Request("Cmodule") = "NS" Then
-            If (Not _genFunc.ConvertToDate(Request("AdmitDate"), _procDate, "dd/MM/yyyy")) Then
+            If (Not _genFun.ConvertToDate(Request("AdmitDate"), _procDate, "dd/MM/yyyy")) Then
                 Throw New Exception("Invalid Admit Date")
             End If
         Else
@@ -44,26 +42,26 @@ Partial Class ChecklistSave
         Try
             _hosSettingsDto = _SettingsBll.GetHospitalSettings
 
-            Dim _ipnumber As String = hdnPatientNo.Value.Trim
-            _ipConsult = _ipconsultBLL.GetIPConsultation(Request("IPno"), _ipnumber, Request("DoCode"), _procDate, "", "", DateTime.MinValue)
+            Dim _patientNo As String = hdnPatientNo.Value.Trim
+            _ipConsult = _ipconsultBLL.GetIPConsultation(Request("IPno"), _patientNo, Request("DoCode"), _procDate, "", "", DateTime.MinValue)
 
-            Dim _opNumber As Long = _ipConsult.OpnKey
+            Dim _opnKey As Long = _ipConsult.OpnKey
 
             If _dtPatDetails.Rows.Count > 0 Then
                 If _dtPatDetails.Rows(0)("PTN_YEARAGE") > 0 Then
-                    _year = _dtPatDetails.Rows(0)("PTN_YEARAGE") & " Years"
+                    _age = _dtPatDetails.Rows(0)("PTN_YEARAGE") & " Years"
                 End If
                 If _dtPatDetails.Rows(0)("PTN_MONTHAGE") > 0 Then
-                    If _year <> "" Then _year = _year & ", "
-                    _year = _year & _dtPatDetails.Rows(0)("PTN_MONTHAGE") & " Months"
+                    If _age <> "" Then _age = _age & ", "
+                    _age = _age & _dtPatDetails.Rows(0)("PTN_MONTHAGE") & " Months"
                 End If
                 If _dtPatDetails.Rows(0)("PTN_DAYAGE") > 0 Then
-                    If _year <> "" Then _year = _year & ", "
-                    _year = _year & _dtPatDetails.Rows(0)("PTN_DAYAGE") & " Days"
+                    If _age <> "" Then _age = _age & ", "
+                    _age = _age & _dtPatDetails.Rows(0)("PTN_DAYAGE") & " Days"
                 End If
                 _sdata = _sdata.Replace("[Patient#]", _dtPatDetails.Rows(0)("PT_NO"))
                 _sdata = _sdata.Replace("[PatientName]", StrConv(_dtPatDetails.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase))
-                _sdata = _sdata.Replace("[Age#]", _year)
+                _sdata = _sdata.Replace("[Age#]", _age)
                 _sdata = _sdata.Replace("[Gender]", GetGender(_dtPatDetails.Rows(0)("PTC_SEX")))
                 If Not IsDBNull(_dtPatDetails.Rows(0)("PTD_DOB")) Then
                     _sdata = _sdata.Replace("[Date Of Birth]", _genFun.GetDateString(_dtPatDetails.Rows(0)("PTD_DOB"), "dd/MM/yyyy"))
@@ -82,10 +80,10 @@ Partial Class ChecklistSave
                 _sdata = _sdata.Replace("[Address]", _dtPatDetails.Rows(0)("PTC_LOADD1").ToString() & "<br/>" & _dtPatDetails.Rows(0)("PTC_LOADD2").ToString() & "<br/>" & _dtPatDetails.Rows(0)("PTC_LOADD3").ToString())
                 _sdata = _sdata.Replace("[Nationality]", _dtPatDetails.Rows(0)("PTC_Nationality").ToString())
                 Dim _Ins As New DataTable
-                Dim _insdata As New InsuranceBLL
+                Dim _insBLL As New InsuranceBLL
                 If Not IsDBNull(_dtPatDetails.Rows(0)("INS_SLNO")) Then
                     If _dtPatDetails.Rows(0)("INS_SLNO") <> "" Then
-                        _Ins = _insdata.LoadInsuranceDetails(_dtPatDetails.Rows(0)("PT_NO").ToString(), _dtPatDetails.Rows(0)("INS_SLNO").ToString())
+                        _Ins = _insBLL.LoadInsuranceDetails(_dtPatDetails.Rows(0)("PT_NO").ToString(), _dtPatDetails.Rows(0)("INS_SLNO").ToString())
                         If _Ins.Rows.Count > 0 Then
                             _sdata = _sdata.Replace("[Insurance]", IIf(IsDBNull(_Ins.Rows(0)("TPANAME")) = False, _Ins.Rows(0)("TPANAME"), _Ins.Rows(0)("INSCOMPANY")))
                             _sdata = _sdata.Replace("[Card NO.]", IIf(IsDBNull(_Ins.Rows(0)("INC_MEMBERID")) = False, _Ins.Rows(0)("INC_MEMBERID"), ""))
@@ -99,11 +97,11 @@ Partial Class ChecklistSave
                 If Request("VisitNo") <> "" Then
                     Dim _apptBll As New AppointmentBLL
                     Dim _dtAppt As New DataTable
-                    Dim japptslno As Long
+                    Dim _apptSlNo As Long
 
                     If _dtPatDetails.Rows(0)("BK_SLNO").ToString <> "" Then
-                        japptslno = CType(_dtPatDetails.Rows(0)("BK_SLNO").ToString, Long)
-                        _dtAppt = _apptBll.GetAppointmentInfo(CType("" + CStr(japptslno) + "", Long), "" + HttpContext.Current.Session.Item("HoCode").ToString + "", "", "S")
+                        _apptSlNo = CLng(_dtPatDetails.Rows(0)("BK_SLNO").ToString)
+                        _dtAppt = _apptBll.GetAppointmentInfo(_apptSlNo, HttpContext.Current.Session.Item("HoCode").ToString, "", "S")
                         If _dtAppt.Rows.Count > 0 Then
                             _sdata = _sdata.Replace("[Appointment Time]", IIf((_dtAppt.Rows(0)("AppnTime").ToString = ""), _
                      "", _
@@ -170,18 +168,17 @@ Partial Class ChecklistSave
             'Start:  Add Rounds Notes to print form
             Dim _sRounds As String = ""
 
-            If _opNumber <> Nothing Then
-                _dtdoc = _doctorBll.GetDatatable("A.DO_CODE = '" + Replace(_ipConsult.DoctorCode, "'", "''") + "'", "", "", "")
+            If _opnKey <> Nothing Then
+                _dtdoc = _docbll.GetDatatable("A.DO_CODE = '" + Replace(_ipConsult.DoctorCode, "'", "''") + "'", "", "", "")
                 _sRounds += "<div style='box-shadow: 1px 1px 2px 3px #7ABDF1;padding: 10px;position: relative;'class='LGShadow' width='100%'><span style='display:inline-block;width:12%;'>Rounds Date</span>:<span style='display:inline-block;width:12%;'>" & Format(_ipConsult.VisitDate, "dd/MM/yyyy") & "</span>Doctor: Dr. " & _dtdoc.Rows(0)("DocName").ToString & ""
                 _sRounds += "</div>"
                 If _sdata.IndexOf("[Diagnosis]") > 0 Then
-                    _snodiag = 1
                     'FOR PATIENT DIAGNOSIS
                     Dim _ipdiagBLL As New IpDiagnosisBLL
                     Dim secondaryDiagCapt As Boolean = False
-                    _dt = _ipdiagBLL.LoadDiagnosis(_ipnumber, _opNumber, Nothing, "", "", "")
+                    _dt = _ipdiagBLL.LoadDiagnosis(_patientNo, _opnKey, Nothing, "", "", "")
 
-                    If CType((If(_dt Is Nothing, 0, If(_dt.Rows.Count > 0, 1, 0))) Or If(_ipConsult.IPOthrDiagnosis.Trim().Length > 0, 1, 0), [Boolean]) Then
+                    If (_dt IsNot Nothing AndAlso _dt.Rows.Count > 0) Or _ipConsult.IPOthrDiagnosis.Trim().Length > 0 Then
                         _sRounds += "<div class='TSDashBoard W98 LGBorder LGShadow'>"
                         _sRounds += "<h4>Diagnosis </h4>"
                         Dim ipPDiagFlag As Boolean = False
@@ -229,13 +226,13 @@ Partial Class ChecklistSave
             If _sdata.IndexOf("[Allergies]") > 0 Then
                 Dim _allergiesBll As New AllergiesBLL
                 Dim _allergyXDt As New DataTable
-                _dt = _allergiesBll.RetrieveAsDt(_ipnumber, 50, "D")
-                _allergyXDt = _allergiesBll.RetrieveAsDt(_ipnumber, 50, "X")
+                _dt = _allergiesBll.RetrieveAsDt(_patientNo, 50, "D")
+                _allergyXDt = _allergiesBll.RetrieveAsDt(_patientNo, 50, "X")
 
 
 
 
-                If CType((If(_dt Is Nothing, 0, If(_dt.Rows.Count > 0, 1, 0))) Or _allergyXDt.Rows.Count, [Boolean]) Then
+                If (_dt IsNot Nothing AndAlso _dt.Rows.Count > 0) Or _allergyXDt.Rows.Count > 0 Then
                     _sRounds += "<div class='TSDashBoard W98 LGBorder LGShadow '>"
                     _sRounds += "<h4 style='background-color: orange;'>Allergies </h4>"
                     _sRounds += "<div class='DashContent' style='margin-bottom: 0px;' >"
@@ -247,71 +244,71 @@ Partial Class ChecklistSave
                     _sRounds += "<div class='SubText'> Drug Allergies </div><br />"
                 End If
 
-                _snodiag = 1
+                _allergyNo = 1
                 For Each _allergyrows In _dt.Rows
-                    _sRounds += "<article>" & _snodiag & ". " & StrConv(_allergyrows("GenericName") & IIf(IsDBNull(_allergyrows("MedicineItem")), "", " (" & _allergyrows("MedicineItem") & ") "), VbStrConv.ProperCase) & "</article>"
-                    _snodiag = _snodiag + 1
+                    _sRounds += "<article>" & _allergyNo & ". " & StrConv(_allergyrows("GenericName") & IIf(IsDBNull(_allergyrows("MedicineItem")), "", " (" & _allergyrows("MedicineItem") & ") "), VbStrConv.ProperCase) & "</article>"
+                    _allergyNo = _allergyNo + 1
                 Next
-                _snodiag = 1
+                _allergyNo = 1
                 For Each _allergyrows In _allergyXDt.Rows
                     If _allergyrows("ALLERGYTYPE") = "E" Then
-                        If _snodiag = 1 Then
+                        If _allergyNo = 1 Then
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
+                        _sRounds += "<article>" & _allergyNo & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
-                        _snodiag = _snodiag + 1
+                        _allergyNo = _allergyNo + 1
                     End If
                 Next
-                _snodiag = 1
+                _allergyNo = 1
                 For Each _allergyrows In _allergyXDt.Rows
                     If _allergyrows("ALLERGYTYPE") = "F" Then
-                        If _snodiag = 1 Then
+                        If _allergyNo = 1 Then
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
+                        _sRounds += "<article>" & _allergyNo & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
-                        _snodiag = _snodiag + 1
+                        _allergyNo = _allergyNo + 1
                     End If
                 Next
 
-                _snodiag = 1
+                _allergyNo = 1
                 For Each _allergyrows In _allergyXDt.Rows
                     If _allergyrows("ALLERGYTYPE") = "P" Then
-                        If _snodiag = 1 Then
+                        If _allergyNo = 1 Then
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
+                        _sRounds += "<article>" & _allergyNo & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
-                        _snodiag = _snodiag + 1
+                        _allergyNo = _allergyNo + 1
                     End If
                 Next
 
-                _snodiag = 1
+                _allergyNo = 1
                 For Each _allergyrows In _allergyXDt.Rows
                     If _allergyrows("ALLERGYTYPE") = "S" Then
-                        If _snodiag = 1 Then
+                        If _allergyNo = 1 Then
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
+                        _sRounds += "<article>" & _allergyNo & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
-                        _snodiag = _snodiag + 1
+                        _allergyNo = _allergyNo + 1
                     End If
                 Next
-                _snodiag = 1
+                _allergyNo = 1
                 For Each _allergyrows In _allergyXDt.Rows
                     If _allergyrows("ALLERGYTYPE") = "O" Then
-                        If _snodiag = 1 Then
+                        If _allergyNo = 1 Then
                             _sRounds = _sRounds & "<div class='SubText'> " & _allergyrows("ALGYTYPE") & " </div><br />"
                         End If
 
-                        _sRounds += "<article>" & _snodiag & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
+                        _sRounds += "<article>" & _allergyNo & ". " & HttpUtility.HtmlEncode(StrConv(_allergyrows("OtherAllergy"), VbStrConv.ProperCase)) & "</article>"
 
-                        _snodiag = _snodiag + 1
+                        _allergyNo = _allergyNo + 1
                     End If
                 Next
 
@@ -372,13 +369,11 @@ Partial Class ChecklistSave
                         _sRounds += "<td class='TableHead'>HCO<sub>3</sub>(%)</td>"
                         _sRounds += "<td class='TableHead'>pH(mol/L)</td>"
                         _sRounds += "</tr>"
-                        _snodiag = 0
                         Dim _drvitals As DataRow
                         For Each _drvitals In _dt.Rows
-                            _snodiag += 1
                             _sRounds += "<tr>"
                             _sRounds += "<td class='TableData'>"
-                            _sRounds += _genFunc.GetDateString(_drvitals("VTD_DATE"), "hh:mm:ss tt")
+                            _sRounds += _genFun.GetDateString(_drvitals("VTD_DATE"), "hh:mm:ss tt")
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData' style='text-align:center'>"
                             If Not IsDBNull(_drvitals("SBP")) Then
@@ -455,7 +450,7 @@ Partial Class ChecklistSave
             If _sdata.IndexOf("[Nurse Notes]") > 0 Then
                 Dim _nursenoteBll As New IPNursingNotesBLL
                 Dim _procDateValue As Date
-                _genFunc.ConvertToDate(_ipConsult.VisitDate.ToString("dd/MM/yyyy"), _procDateValue, "dd/MM/yyyy")
+                _genFun.ConvertToDate(_ipConsult.VisitDate.ToString("dd/MM/yyyy"), _procDateValue, "dd/MM/yyyy")
                 _dt = _nursenoteBll.GetNursingNotes(_ipConsult.VisitSlNo, _procDateValue, "")
                 If Not _dt Is Nothing Then
                     If _dt.Rows.Count > 0 Then
@@ -478,26 +473,26 @@ Partial Class ChecklistSave
                         _sRounds += "<td class='TableHead'>Nurse</td>"
                         _sRounds += "</tr>"
 
-                        Dim _drvitals As DataRow
-                        For Each _drvitals In _dt.Rows
+                        Dim _drNote As DataRow
+                        For Each _drNote In _dt.Rows
 
                             _sRounds += "<tr>"
                             _sRounds += "<td class='TableData'>"
-                            _sRounds += _genFunc.GetDateString(_drvitals("NTD_DATE"), "hh:mm:ss tt")
+                            _sRounds += _genFun.GetDateString(_drNote("NTD_DATE"), "hh:mm:ss tt")
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData' style='word-break: break-word;'>"
-                            If Not IsDBNull(_drvitals("Nursing_Note")) Then
-                                _sRounds &= HttpUtility.HtmlEncode(_drvitals("Nursing_Note").ToString())
+                            If Not IsDBNull(_drNote("Nursing_Note")) Then
+                                _sRounds &= HttpUtility.HtmlEncode(_drNote("Nursing_Note").ToString())
                             End If
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData'>"
-                            If Not IsDBNull(_drvitals("Planof_Action")) Then
-                                _sRounds &= HttpUtility.HtmlEncode(_drvitals("Planof_Action").ToString())
+                            If Not IsDBNull(_drNote("Planof_Action")) Then
+                                _sRounds &= HttpUtility.HtmlEncode(_drNote("Planof_Action").ToString())
                             End If
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData'>"
-                            If Not IsDBNull(_drvitals("UseName")) Then
-                                _sRounds &= _drvitals("UseName")
+                            If Not IsDBNull(_drNote("UseName")) Then
+                                _sRounds &= _drNote("UseName")
                             End If
                             _sRounds += "</td>"
                             _sRounds += "</tr>"
@@ -527,7 +522,7 @@ Partial Class ChecklistSave
                 Dim dValue As Double = 0
                 Dim sAdvice As String = ""
                 _dt = New DataTable
-                If Val(_opNumber) > 0 Then
+                If _opnKey > 0 Then
                     _dt = _medReqBLL.GetMedicineRequest(CStr(_ipConsult.OpnKey), "", False)
                 End If
 
@@ -631,7 +626,7 @@ Partial Class ChecklistSave
                 Dim _invstDt As New DataTable
                 Dim sProc As String = ""
                 Dim sProcName As String = ""
-                _invstDt = _invstBll.LoadInvestigations(Val(_opNumber), Nothing, Nothing, Nothing, Nothing, "")
+                _invstDt = _invstBll.LoadInvestigations(_opnKey, Nothing, Nothing, Nothing, Nothing, "")
                 If _invstDt.Rows.Count > 0 Then
                     _sRounds += "<div class='TSDashBoard LGBorder LGShadow W60 W98'>"
                     _sRounds += "<h4>Investigation Orders <img src='../img/minimize16.png' border='0' class='DocMaximize FLR' title='Minimize View'></h4>"
@@ -666,7 +661,7 @@ Partial Class ChecklistSave
                     _orderNo += 1
                     _sRounds += "<tr>"
                     _sRounds += "<td class='TableData'>" & _orderNo & "</td>"
-                    _genFunc.ConvertToDate(_drInvst("ReqDate"), _reqDate, "dd/MM/yyyy hh:mm:ss tt")
+                    _genFun.ConvertToDate(_drInvst("ReqDate"), _reqDate, "dd/MM/yyyy hh:mm:ss tt")
                     _sRounds += "<td class='TableData' style='text-align:left;'>" & _reqDate.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "</td>"
                     _sRounds += "<td class='TableData' style='text-align:left;'>" & StrConv(_drInvst("Description"), VbStrConv.ProperCase) & "</td>"
                     _sRounds = _sRounds & "<td class='TableData' style='word-break:break-word;'>" & IIf(IsDBNull(_drInvst("Remarks")), "", HttpUtility.HtmlEncode(_drInvst("Remarks").ToString())) & "</td>"
@@ -705,7 +700,7 @@ Partial Class ChecklistSave
             _sRounds = ""
             If _sdata.IndexOf("[Progress Notes]") > 0 Then
                 _dt = New DataTable
-                If Val(_opNumber) > 0 Then
+                If _opnKey > 0 Then
                     _dt = _ipVisitedBLL.GetRoundsofDoctor(_ipConsult.OpnKey, _ipConsult.PatientNo, 0, "S", "", "", "", "N")
                 End If
 
@@ -732,16 +727,16 @@ Partial Class ChecklistSave
                             _sRounds += "<tr>"
                             _sRounds += "<td class='TableData'>"
                             If Not IsDBNull(_drRounds("IRD_ROUNDSDATE")) Then
-                                _sRounds += _genFunc.GetDateString(_drRounds("IRD_ROUNDSDATE"), "dd/MM/yyyy")
+                                _sRounds += _genFun.GetDateString(_drRounds("IRD_ROUNDSDATE"), "dd/MM/yyyy")
                             ElseIf Not IsDBNull(_drRounds("VSD_DATE")) Then
-                                _sRounds += _genFunc.GetDateString(_drRounds("VSD_DATE"), "dd/MM/yyyy")
+                                _sRounds += _genFun.GetDateString(_drRounds("VSD_DATE"), "dd/MM/yyyy")
                             End If
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData'>"
                             If Not IsDBNull(_drRounds("IRD_ROUNDSDATE")) Then
-                                _sRounds += _genFunc.GetDateString(_drRounds("IRD_ROUNDSDATE"), "hh:mm:ss tt")
+                                _sRounds += _genFun.GetDateString(_drRounds("IRD_ROUNDSDATE"), "hh:mm:ss tt")
                             ElseIf Not IsDBNull(_drRounds("VSD_DATE")) Then
-                                _sRounds += _genFunc.GetDateString(_drRounds("VSD_DATE"), "hh:mm:ss tt")
+                                _sRounds += _genFun.GetDateString(_drRounds("VSD_DATE"), "hh:mm:ss tt")
                             End If
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData'>"
@@ -807,9 +802,8 @@ Partial Class ChecklistSave
             'Start: Add Care Plan to print form
             _sRounds = ""
             If _sdata.IndexOf("[Care Plan]") > 0 Then
-                Dim _roundsBll As New IpPatientRoundsBLL
                 _dt = New DataTable
-                If Val(_opNumber) > 0 Then
+                If _opnKey > 0 Then
                     _dt = _ipVisitedBLL.GetRoundsofDoctor(_ipConsult.OpnKey, _ipConsult.PatientNo, 0, "S", "", "", "", "N")
                 End If
 
@@ -841,17 +835,17 @@ Partial Class ChecklistSave
                                 _sRounds += "<tr>"
                                 _sRounds += "<td class='TableData' >"
                                 If Not IsDBNull(_drRounds("IRD_ROUNDSDATE")) Then
-                                    _sRounds += _genFunc.GetDateString(_drRounds("IRD_ROUNDSDATE"), "dd/MM/yyyy")
+                                    _sRounds += _genFun.GetDateString(_drRounds("IRD_ROUNDSDATE"), "dd/MM/yyyy")
                                 ElseIf Not IsDBNull(_drRounds("VSD_DATE")) Then
-                                    _sRounds += _genFunc.GetDateString(_drRounds("VSD_DATE"), "dd/MM/yyyy")
+                                    _sRounds += _genFun.GetDateString(_drRounds("VSD_DATE"), "dd/MM/yyyy")
                                 End If
                                 _sRounds += "</td>"
 
                                 _sRounds += "<td class='TableData' >"
                                 If Not IsDBNull(_drRounds("IRD_ROUNDSDATE")) Then
-                                    _sRounds += _genFunc.GetDateString(_drRounds("IRD_ROUNDSDATE"), "hh:mm:ss tt")
+                                    _sRounds += _genFun.GetDateString(_drRounds("IRD_ROUNDSDATE"), "hh:mm:ss tt")
                                 ElseIf Not IsDBNull(_drRounds("VSD_DATE")) Then
-                                    _sRounds += _genFunc.GetDateString(_drRounds("VSD_DATE"), "hh:mm:ss tt")
+                                    _sRounds += _genFun.GetDateString(_drRounds("VSD_DATE"), "hh:mm:ss tt")
                                 End If
                                 _sRounds += "</td>"
                                 _sRounds += "<td class='TableData'>"
@@ -958,20 +952,18 @@ Partial Class ChecklistSave
                         _sRounds += "<td class='TableHead'>SpO2(%)</td>"
                         _sRounds += "<td class='TableHead'>BIS</td>"
                         _sRounds += "</tr>"
-                        _snodiag = 0
 
                         For Each _drvitals In _dt.Rows
-                            _snodiag += 1
                             _sRounds += "<tr>"
                             _sRounds += "<td class='TableData'>"
-                            _sRounds += _genFunc.GetDateString(_drvitals("VitalsReadDate"), "dd/MM/yyyy hh:mm:ss tt")
+                            _sRounds += _genFun.GetDateString(_drvitals("VitalsReadDate"), "dd/MM/yyyy hh:mm:ss tt")
                             _sRounds += "</td>"
                             _sRounds += "<td class='TableData' style='text-align:center'>"
                             If Not IsDBNull(_drvitals("SBP")) Then
                                 _sRounds &= _drvitals("SBP")
                             End If
                             If Not IsDBNull(_drvitals("SBP")) Or Not IsDBNull(_drvitals("DBP")) Then
-                                _sRounds += "" & "/" & ""
+                                _sRounds += "/"
                             End If
                             If Not IsDBNull(_drvitals("DBP")) Then
                                 _sRounds &= _drvitals("DBP")
@@ -1027,9 +1019,8 @@ Partial Class ChecklistSave
             Return _sdata
 
         Catch ex As Exception
-            Dim _genFunCatch As New GenFunction
             'write to log file
-            _genFunCatch.AddToLogFile("Method : " & _
+            _genFun.AddToLogFile("Method : " & _
                                       System.Reflection.MethodBase.GetCurrentMethod().Name & _
                                       " , Exception: " & ex.Message & _
                                       " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
