@@ -22,18 +22,14 @@ Partial Public Class ChecklistSave
 
         Dim _bizDoc As New DoctorBLL
         Dim _objDoc As New DoctorDto
-        Dim _bizset As SettingsBLL
-        Dim _objHosset As HospitalSettingsDto = New HospitalSettingsDto
-        _bizset = New SettingsBLL
-        _objHosset = _bizset.GetHospitalSettings
+        Dim _bizset As New SettingsBLL
+        Dim _objHosset As HospitalSettingsDto = _bizset.GetHospitalSettings
         Dim _objCri As New Criteria
         Dim _dt As New DataTable
         Dim _Diag As Boolean = False
-        Dim _Medi As Boolean = False
         Dim _sComm As String = ""
         Dim _iSrNo As Integer = 0
-        Dim _dMSize As Double = 0
-        Dim _bPreg As Boolean
+        Dim _dDosage As Double = 0
         Dim _lOpKey As Long
         Dim _pPatNo, age As String
         Dim _sRem As String = ""
@@ -88,10 +84,10 @@ Partial Public Class ChecklistSave
             End If
             Dim bizappn As New AppointmentBLL
             Dim dtapp As New DataTable
-            Dim i_Slno As Long
+            Dim _apptSlNo As Long
             If _dtPatDetails.Rows(0)("BK_SLNO").ToString() <> "" Then
-                i_Slno = _dtPatDetails.Rows(0)("BK_SLNO").ToString()
-                dtapp = bizappn.GetAppointmentInfo("" & i_Slno & "", "" & HttpContext.Current.Session("HoCode").ToString() & "", "", "S")
+                _apptSlNo = _dtPatDetails.Rows(0)("BK_SLNO").ToString()
+                dtapp = bizappn.GetAppointmentInfo(_apptSlNo, HttpContext.Current.Session("HoCode").ToString(), "", "S")
                 If dtapp.Rows.Count > 0 Then
                     _sdata = _sdata.Replace("[Appointment Time]", IIf(dtapp.Rows(0)("AppnTime").ToString() <> "", dtapp.Rows(0)("AppnTime").ToString(), ""))
                 Else
@@ -178,8 +174,8 @@ Partial Public Class ChecklistSave
         ' prescription
         _sComm = ""
         If _sdata.IndexOf("[Prescription]") > 0 Then
-            If Val(_lOpKey) > 0 Then
-                _dt = _bizPres.LoadPrescription(Val(_lOpKey), "N", "", "", "")
+            If _lOpKey > 0 Then
+                _dt = _bizPres.LoadPrescription(_lOpKey, "N", "", "", "")
             End If
 
             If _dt.Rows.Count > 0 Then
@@ -196,13 +192,13 @@ Partial Public Class ChecklistSave
                 _sComm += " </tr>"
                 For Each tRow As DataRow In _dt.Rows
                     _iSrNo += 1
-                    If Not IsDBNull(tRow("Dosage")) = True Then _dMSize = Val(tRow("Dosage")) Else _dMSize = 0
+                    If Not IsDBNull(tRow("Dosage")) = True Then _dDosage = Val(tRow("Dosage")) Else _dDosage = 0
                     _sComm += " <tr>"
 
                     _sComm += " <td class='TableData'>" & _iSrNo & "</td>"
                     _sComm += " <td class='TableData' style='white-space:pre-wrap;'>" & HtmlText(StrConv(tRow("GenericName"), VbStrConv.ProperCase)) & " (" & HtmlText(StrConv(tRow("MedicineName"), VbStrConv.ProperCase)) & ")</td>"
                     _sComm += " <td class='TableData'>" & HtmlText(tRow("Strength")) & "</td>"
-                    _sComm += " <td class='TableData'>" & _dMSize & " " & HtmlText(StrConv(IIf(IsDBNull(tRow("UOM")), "", tRow("UOM")), VbStrConv.ProperCase)) & "</td>"
+                    _sComm += " <td class='TableData'>" & _dDosage & " " & HtmlText(StrConv(IIf(IsDBNull(tRow("UOM")), "", tRow("UOM")), VbStrConv.ProperCase)) & "</td>"
                     _sComm += " <td class='TableData'>" & HtmlText(tRow("Frequency")) & "</td>"
                     _sComm += " <td class='TableData'>" & HtmlText(tRow("Route")) & "</td>"
                     _sComm += " <td class='TableData'>" & HtmlText(tRow("Period")) & " " & HtmlText(tRow("PeriodTypeDesc")) & "</td>"
@@ -222,62 +218,62 @@ Partial Public Class ChecklistSave
         If _sdata.IndexOf("[Vital Signs]") > 0 Then
             Dim _viBiz As New VitalsBLL
             _dt = _viBiz.RetrieveByVisitDate(_pPatNo, 10, _OPConsultDto.VisitDate, "", "")
-            Dim _lastviewDate As DataRow = _dt.Select("", "ENT_DATE desc").FirstOrDefault()
+            Dim _lastVitals As DataRow = _dt.Select("", "ENT_DATE desc").FirstOrDefault()
 
-            If _lastviewDate IsNot Nothing Then
+            If _lastVitals IsNot Nothing Then
                 _sComm += "<div style='width:90%;margin-left:3px;'>"
                 _sComm += "<table class='TableData' style='width:100%;border:1px solid #999494;color:black;' id='tblVitals' >"
-                _sComm += "<tr><th colspan='18' style='background-color: #CFCFCF;padding: 5px;color: black;'>" & _genFun.GetDateString(CDate(_lastviewDate("ENT_DATE")), "dd/MM/yyyy hh:mm:ss tt") & "</th></tr>"
+                _sComm += "<tr><th colspan='18' style='background-color: #CFCFCF;padding: 5px;color: black;'>" & _genFun.GetDateString(CDate(_lastVitals("ENT_DATE")), "dd/MM/yyyy hh:mm:ss tt") & "</th></tr>"
                 _sComm += "<tr> "
-                If Val(_lastviewDate("TEMPERATURE")) <> 0 Then
+                If Val(_lastVitals("TEMPERATURE")) <> 0 Then
                     _sComm += "<th style='background-color: #E7E4E4;width:5%'>Temp.</th>"
                 End If
 
-                If Val(_lastviewDate("PULSE")) <> 0 Then
+                If Val(_lastVitals("PULSE")) <> 0 Then
                     _sComm += "<th style='background-color: #E7E4E4;width:5%'>Pulse</th>"
                 End If
-                If Val(_lastviewDate("RESPIRATION")) <> 0 Then
+                If Val(_lastVitals("RESPIRATION")) <> 0 Then
                     _sComm += "<th style='background-color: #E7E4E4;width:5%'>Resp.</th>"
                 End If
-                If Val(_lastviewDate("SBP")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BP</th>"
-                If Val(_lastviewDate("WEIGHT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Weight</th>"
-                If Val(_lastviewDate("HEIGHT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Height</th>"
-                If Val(_lastviewDate("BMI")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BMI</th>"
-                If Val(_lastviewDate("BSA")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BSA</th>"
-                If Val(_lastviewDate("HR")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>HR</th>"
-                If Val(_lastviewDate("HEADC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Head Circ.</th>"
-                If Val(_lastviewDate("BIRTHWEIGHT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Birth Wt.</th>"
-                If Val(_lastviewDate("WAISTC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Waist Circ.</th>"
-                If Val(_lastviewDate("HIPC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Hip Circ.</th>"
-                If Val(_lastviewDate("MIDARMC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Mid-arm Circ.</th>"
-                If Val(_lastviewDate("HEADNECKC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Head Neck Circ.</th>"
-                If Val(_lastviewDate("SPO2")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>SpO<sub>2</sub></th>"
-                If Val(_lastviewDate("CRT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>CRT</th>"
-                If Val(_lastviewDate("BGLEVEL")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BG Level</th>"
-                If Val(_lastviewDate("PAINSCORE")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Pain Score</th>"
+                If Val(_lastVitals("SBP")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BP</th>"
+                If Val(_lastVitals("WEIGHT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Weight</th>"
+                If Val(_lastVitals("HEIGHT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Height</th>"
+                If Val(_lastVitals("BMI")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BMI</th>"
+                If Val(_lastVitals("BSA")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BSA</th>"
+                If Val(_lastVitals("HR")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>HR</th>"
+                If Val(_lastVitals("HEADC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Head Circ.</th>"
+                If Val(_lastVitals("BIRTHWEIGHT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Birth Wt.</th>"
+                If Val(_lastVitals("WAISTC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Waist Circ.</th>"
+                If Val(_lastVitals("HIPC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Hip Circ.</th>"
+                If Val(_lastVitals("MIDARMC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Mid-arm Circ.</th>"
+                If Val(_lastVitals("HEADNECKC")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Head Neck Circ.</th>"
+                If Val(_lastVitals("SPO2")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>SpO<sub>2</sub></th>"
+                If Val(_lastVitals("CRT")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>CRT</th>"
+                If Val(_lastVitals("BGLEVEL")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>BG Level</th>"
+                If Val(_lastVitals("PAINSCORE")) <> 0 Then _sComm += "<th style='background-color: #E7E4E4;width:5%'>Pain Score</th>"
                 _sComm += "</tr> "
                 _sComm += "<tr> "
-                _sComm += If(Val(_lastviewDate("TEMPERATURE")) <> 0, "<td> <b> " & _lastviewDate("TEMPERATURE") & "<sup> O</sup>" & If(_objHosset.DefaultUnitOfTemp = "F", "F", "C") & " </b></td>", "")
-                _sComm += If(Val(_lastviewDate("PULSE")) <> 0, "<td>  <b> " & _lastviewDate("PULSE") & "/min </b></td>", "")
+                _sComm += If(Val(_lastVitals("TEMPERATURE")) <> 0, "<td> <b> " & _lastVitals("TEMPERATURE") & "<sup> O</sup>" & If(_objHosset.DefaultUnitOfTemp = "F", "F", "C") & " </b></td>", "")
+                _sComm += If(Val(_lastVitals("PULSE")) <> 0, "<td>  <b> " & _lastVitals("PULSE") & "/min </b></td>", "")
 
-                _sComm += If(Val(_lastviewDate("RESPIRATION")) <> 0, "<td>  <b> " & _lastviewDate("RESPIRATION") & "/min </b></td>", "")
+                _sComm += If(Val(_lastVitals("RESPIRATION")) <> 0, "<td>  <b> " & _lastVitals("RESPIRATION") & "/min </b></td>", "")
 
-                _sComm += If(Val(_lastviewDate("SBP")) <> 0, "<td>  <b> " & _lastviewDate("SBP") & "-" & _lastviewDate("DBP") & " mm Hg </b></td>", "")
-                _sComm += If(Val(_lastviewDate("WEIGHT")) <> 0, "<td>  <b> " & _lastviewDate("WEIGHT") & " kg </b></td>", "")
-                _sComm += If(Val(_lastviewDate("HEIGHT")) <> 0, "<td>  <b> " & _lastviewDate("HEIGHT") & " cm </b></td>", "")
-                _sComm += If(Val(_lastviewDate("BMI")) <> 0, "<td>  <b> " & _lastviewDate("BMI") & " kg/m<sup>2</sup> </b></td>", "")
-                _sComm += If(Val(_lastviewDate("BSA")) <> 0, "<td>  <b> " & _lastviewDate("BSA") & "m<sup>2</sup> </b></td>", "")
-                _sComm += If(Val(_lastviewDate("HR")) <> 0, "<td>  <b> " & _lastviewDate("HR") & "/min </b></td>", "")
-                _sComm += If(Val(_lastviewDate("HEADC")) <> 0, "<td>  <b> " & _lastviewDate("HEADC") & " cm </b></td>", "")
-                _sComm += If(Val(_lastviewDate("BIRTHWEIGHT")) <> 0, "<td>  <b> " & _lastviewDate("BIRTHWEIGHT") & " kg </b></td>", "")
-                _sComm += If(Val(_lastviewDate("WAISTC")) <> 0, "<td>  <b> " & _lastviewDate("WAISTC") & " cm </b></td>", "")
-                _sComm += If(Val(_lastviewDate("HIPC")) <> 0, "<td>  <b> " & _lastviewDate("HIPC") & " cm </b></td>", "")
-                _sComm += If(Val(_lastviewDate("MIDARMC")) <> 0, "<td>  <b> " & _lastviewDate("MIDARMC") & " cm </b></td>", "")
-                _sComm += If(Val(_lastviewDate("HEADNECKC")) <> 0, "<td>  <b> " & _lastviewDate("HEADNECKC") & " cm </b></td>", "")
-                _sComm += If(Val(_lastviewDate("SPO2")) <> 0, "<td>  <b> " & _lastviewDate("SPO2") & " % </b></td>", "")
-                _sComm += If(Val(_lastviewDate("CRT")) <> 0, "<td>  <b>" & _lastviewDate("CRT") & " sec </b></td>", "")
-                _sComm += If(Val(_lastviewDate("BGLEVEL")) <> 0, "<td>  <b>" & _lastviewDate("BGLEVEL") & " mg/dl </b></td>", "")
-                _sComm += If(Val(_lastviewDate("PAINSCORE")) <> 0, "<td>  <b>" & Format(_lastviewDate("PAINSCORE"), "0") & " </b></td>", "")
+                _sComm += If(Val(_lastVitals("SBP")) <> 0, "<td>  <b> " & _lastVitals("SBP") & "-" & _lastVitals("DBP") & " mm Hg </b></td>", "")
+                _sComm += If(Val(_lastVitals("WEIGHT")) <> 0, "<td>  <b> " & _lastVitals("WEIGHT") & " kg </b></td>", "")
+                _sComm += If(Val(_lastVitals("HEIGHT")) <> 0, "<td>  <b> " & _lastVitals("HEIGHT") & " cm </b></td>", "")
+                _sComm += If(Val(_lastVitals("BMI")) <> 0, "<td>  <b> " & _lastVitals("BMI") & " kg/m<sup>2</sup> </b></td>", "")
+                _sComm += If(Val(_lastVitals("BSA")) <> 0, "<td>  <b> " & _lastVitals("BSA") & "m<sup>2</sup> </b></td>", "")
+                _sComm += If(Val(_lastVitals("HR")) <> 0, "<td>  <b> " & _lastVitals("HR") & "/min </b></td>", "")
+                _sComm += If(Val(_lastVitals("HEADC")) <> 0, "<td>  <b> " & _lastVitals("HEADC") & " cm </b></td>", "")
+                _sComm += If(Val(_lastVitals("BIRTHWEIGHT")) <> 0, "<td>  <b> " & _lastVitals("BIRTHWEIGHT") & " kg </b></td>", "")
+                _sComm += If(Val(_lastVitals("WAISTC")) <> 0, "<td>  <b> " & _lastVitals("WAISTC") & " cm </b></td>", "")
+                _sComm += If(Val(_lastVitals("HIPC")) <> 0, "<td>  <b> " & _lastVitals("HIPC") & " cm </b></td>", "")
+                _sComm += If(Val(_lastVitals("MIDARMC")) <> 0, "<td>  <b> " & _lastVitals("MIDARMC") & " cm </b></td>", "")
+                _sComm += If(Val(_lastVitals("HEADNECKC")) <> 0, "<td>  <b> " & _lastVitals("HEADNECKC") & " cm </b></td>", "")
+                _sComm += If(Val(_lastVitals("SPO2")) <> 0, "<td>  <b> " & _lastVitals("SPO2") & " % </b></td>", "")
+                _sComm += If(Val(_lastVitals("CRT")) <> 0, "<td>  <b>" & _lastVitals("CRT") & " sec </b></td>", "")
+                _sComm += If(Val(_lastVitals("BGLEVEL")) <> 0, "<td>  <b>" & _lastVitals("BGLEVEL") & " mg/dl </b></td>", "")
+                _sComm += If(Val(_lastVitals("PAINSCORE")) <> 0, "<td>  <b>" & Format(_lastVitals("PAINSCORE"), "0") & " </b></td>", "")
                 _sComm += "</tr> "
                 _sComm += "</table>"
                 _sComm += "</div>"
@@ -293,9 +289,9 @@ Partial Public Class ChecklistSave
         _sComm = ""
         If _sdata.IndexOf("[Allergies]") > 0 Then
             Dim _bizAll As New AllergiesBLL
-            Dim _bizAllOth As New DataTable
+            Dim _dtAllOth As New DataTable
             _dt = _bizAll.RetrieveAsDt(_pPatNo, 50, "D")
-            _bizAllOth = _bizAll.RetrieveAsDt(_pPatNo, 50, "X")
+            _dtAllOth = _bizAll.RetrieveAsDt(_pPatNo, 50, "X")
             If _dt.Rows.Count > 0 Then
                 _sComm += " <table class='TableData' style='width:100%;'>"
             End If
@@ -316,18 +312,18 @@ Partial Public Class ChecklistSave
                 _sComm += " </table>"
             End If
             idx = 1
-            If _bizAllOth.Rows.Count > 0 Then
+            If _dtAllOth.Rows.Count > 0 Then
                 _sComm += " <table class='TableData' style='width:100%;'>"
             End If
-            If _bizAllOth.Rows.Count > 0 Then
+            If _dtAllOth.Rows.Count > 0 Then
                 _sComm += "    <tr>"
                 _sComm += "   <td  class='PrintSubTitle'>Other Allergies</td>"
                 _sComm += "   </tr>"
 
             End If
-            For Each Rowtrow As DataRow In _bizAllOth.Rows
+            For Each tRow As DataRow In _dtAllOth.Rows
                 _sComm += "    <tr>"
-                _sComm += "   <td style='white-space:normal;color: rgb(255, 68, 68);'>" & idx & ". " & HtmlText(StrConv(Rowtrow("ALGYTYPE") & " (" & Rowtrow("OtherAllergy") & ") ", VbStrConv.ProperCase)) & "</td>"
+                _sComm += "   <td style='white-space:normal;color: rgb(255, 68, 68);'>" & idx & ". " & HtmlText(StrConv(tRow("ALGYTYPE") & " (" & tRow("OtherAllergy") & ") ", VbStrConv.ProperCase)) & "</td>"
                 _sComm += "   </tr>"
                 idx = idx + 1
             Next
@@ -340,7 +336,7 @@ Partial Public Class ChecklistSave
                 _sComm += "    <tr><td colspan='2' style='white-space:normal;color: rgb(255, 68, 68);'>" & HtmlText(_OPConsultDto.OtherAllergy) & "</td></tr>"
                 _sComm += " </table>"
             End If
-            If _bizAllOth.Rows.Count > 0 Then
+            If _dtAllOth.Rows.Count > 0 Then
                 _sComm += " </table>"
             End If
             If _sComm <> "" Then
@@ -362,9 +358,9 @@ Partial Public Class ChecklistSave
                 _sComm += "   <th class='TableHead' style='width:25%;' align='left' >Chief Complaints</th>"
                 _sComm += "   <th class='TableHead' style='width:75%;' align='left'>Remarks</th>"
                 _sComm += "   </tr>"
-                For Each RowTrow As DataRow In _dt.Rows
-                    _sComm += "<tr><td>" & HtmlText(RowTrow("DESCRIPTION")) & " " & IIf(Val(RowTrow("Period")) > 0, "(" & RowTrow("Period") & " " & GetPeriodType(RowTrow("PERIODTYPE")) & ")", "") & "</td>"
-                    _sComm += "<td style='white-space:normal;'>" & HtmlText(RowTrow("REMARKS")) & "</td></tr>"
+                For Each tRow As DataRow In _dt.Rows
+                    _sComm += "<tr><td>" & HtmlText(tRow("DESCRIPTION")) & " " & IIf(Val(tRow("Period")) > 0, "(" & tRow("Period") & " " & GetPeriodType(tRow("PERIODTYPE")) & ")", "") & "</td>"
+                    _sComm += "<td style='white-space:normal;'>" & HtmlText(tRow("REMARKS")) & "</td></tr>"
                 Next
             Else
                 If _OPConsultDto.Complaints.Length > 0 Then
@@ -400,9 +396,7 @@ Partial Public Class ChecklistSave
             End If
             _sComm += " </table>"
 
-            _bPreg = False
             _dt = _biz.LoadCompExam(_lOpKey, "5", "", "", "", "", 0)
-            _bPreg = True
             _sComm += " <table class='TableData' style='width:100%;'>"
             If _dt.Rows.Count > 0 Then
                 _sComm += "<tr><td  class='PrintSubTitle'>Review of systems</td><td>&nbsp;</td></tr>"
@@ -441,9 +435,7 @@ Partial Public Class ChecklistSave
                 End If
 
             End If
-            If _bPreg = True Then
-                _sComm += "</table>"
-            End If
+            _sComm += "</table>"
 
             If _sComm <> "" Then
                 _sdata = _sdata.Replace("[Complaints]", _sComm)
