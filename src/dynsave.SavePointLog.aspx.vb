@@ -27,16 +27,15 @@ Partial Public Class ChecklistSave
     Private Sub FillRepeaterFromIpCheckListLog(ByVal _Serial As String, ByVal _LogDate As Date)
 
         Dim iGroupLevel As Integer = -1
-        Dim DynId As Integer = 0
+        Dim iQuoteCount As Integer = 0
 
         Dim dt As New DataTable
         Dim dynBll As New DynBLL
         Dim objDyn As New DynDto
-        Dim fn As New GenFunction
         Dim dtQuestion As DataTable = New DataTable
-        Dim dtPatientCheckList As DataTable = New DataTable
+        Dim dtPatient As DataTable = New DataTable
         Dim sValue As String = ""
-        Dim sList As String = ""
+        Dim sControlId As String = ""
         Dim objPatient As New PatientBLL
 
 
@@ -78,9 +77,9 @@ Partial Public Class ChecklistSave
 
 
             If Len(Request("IPNO")) > 0 Then ' For IP
-                dtPatientCheckList = objPatient.GetPatientById(objDyn.PatientNo, "IP", objDyn.IpNo, sVisitNo, "")
+                dtPatient = objPatient.GetPatientById(objDyn.PatientNo, "IP", objDyn.IpNo, sVisitNo, "")
             Else
-                dtPatientCheckList = objPatient.GetPatientById(objDyn.PatientNo, "", "", If(Not Request("VisitNo") = Nothing, Request("VisitNo").ToString(), ""), "")
+                dtPatient = objPatient.GetPatientById(objDyn.PatientNo, "", "", If(Not Request("VisitNo") = Nothing, Request("VisitNo").ToString(), ""), "")
             End If
 
 
@@ -98,7 +97,7 @@ Partial Public Class ChecklistSave
                 lblReportTitle.InnerText = dt.Rows(0)("CKL_NAME")
 
                 If Not IsDBNull(dt.Rows(0)("ICD_ENTDATE")) Then
-                    txtDate.Value = fn.GetDateString(dt.Rows(0)("ICD_ENTDATE"), "dd/MM/yyyy hh:mm:ss tt")
+                    txtDate.Value = _genFun.GetDateString(dt.Rows(0)("ICD_ENTDATE"), "dd/MM/yyyy hh:mm:ss tt")
                 End If
 
             End If
@@ -156,19 +155,19 @@ Partial Public Class ChecklistSave
 
                     Select Case dt.Rows(m)("CONTROLTYPE").ToString()
                         Case "T"
-                            sList = "txt" & dt.Rows(m)("CD_CODE")
+                            sControlId = "txt" & dt.Rows(m)("CD_CODE")
                         Case "M"
-                            sList = "txt" & dt.Rows(m)("CD_CODE")
+                            sControlId = "txt" & dt.Rows(m)("CD_CODE")
                         Case "C"
-                            sList = "chk" & dt.Rows(m)("CD_CODE")
+                            sControlId = "chk" & dt.Rows(m)("CD_CODE")
                         Case "R"
-                            sList = "rdo" & dt.Rows(m)("CD_CODE")
+                            sControlId = "rdo" & dt.Rows(m)("CD_CODE")
                         Case "K"
-                            sList = "div" & dt.Rows(m)("CD_CODE")
+                            sControlId = "div" & dt.Rows(m)("CD_CODE")
                     End Select
 
 
-                    sValues += "<div class='divAnswer' data-type='" & dt.Rows(m)("CONTROLTYPE").ToString() & "' data-id='" & sList & "' > "
+                    sValues += "<div class='divAnswer' data-type='" & dt.Rows(m)("CONTROLTYPE").ToString() & "' data-id='" & sControlId & "' > "
                     sValues += "<input type='hidden' id='hdnChkItem' value='" & dt.Rows(m)("CD_CODE") & "' />"
                     If (Not IsDBNull(dt.Rows(m)("ICC_VALUE"))) Then
                         sValue = dt.Rows(m)("ICC_VALUE").ToString()
@@ -193,8 +192,8 @@ Partial Public Class ChecklistSave
                             For x = 0 To sOption.Length - 1
                                 Actualans += sOption(x)
 
-                                DynId = Actualans.Split("""").Length - 1
-                                If (DynId Mod 2 > 0) Then
+                                iQuoteCount = Actualans.Split("""").Length - 1
+                                If (iQuoteCount Mod 2 > 0) Then
                                     sOption(x) = ""
                                     Actualans += ","
                                 Else
@@ -209,8 +208,8 @@ Partial Public Class ChecklistSave
                             For n = 0 To sAnswers.Length - 1
                                 Actualans += sAnswers(n)
 
-                                DynId = Actualans.Split("""").Length - 1
-                                If (DynId Mod 2 > 0) Then
+                                iQuoteCount = Actualans.Split("""").Length - 1
+                                If (iQuoteCount Mod 2 > 0) Then
                                     sAnswers(n) = ""
                                     Actualans += ","
                                 Else
@@ -301,18 +300,18 @@ Partial Public Class ChecklistSave
 
                 If Not IsDBNull(dt.Rows(m)("ckc_type")) Then
                     If dt.Rows(m)("ckc_type") = "O" Then
-                        sValues = getCovertedData(sValues, dtPatientCheckList)
+                        sValues = getCovertedData(sValues, dtPatient)
                         sValues = cleanCovertedData(sValues)
                     ElseIf dt.Rows(m)("ckc_type") = "I" Then
-                        sValues = getCovertedDataIP(sValues, dtPatientCheckList)
+                        sValues = getCovertedDataIP(sValues, dtPatient)
                         sValues = cleanCovertedData(sValues)
 
                     ElseIf dt.Rows(m)("ckc_type") = "B" Then
                         If Request("OPIP") = "OP" Then
-                            sValues = getCovertedData(sValues, dtPatientCheckList)
+                            sValues = getCovertedData(sValues, dtPatient)
                             sValues = cleanCovertedData(sValues)
                         Else
-                            sValues = getCovertedDataIP(sValues, dtPatientCheckList)
+                            sValues = getCovertedDataIP(sValues, dtPatient)
                             sValues = cleanCovertedData(sValues)
 
                         End If
@@ -327,7 +326,7 @@ Partial Public Class ChecklistSave
                 Dim dr As DataRow = dtQuestion.NewRow
                 dr("sHtml") = sValues
                 dr("CD_CODE") = dt.Rows(m)("CD_CODE")
-                dr("ControlId") = sList
+                dr("ControlId") = sControlId
                 dtQuestion.Rows.Add(dr)
             Next
 
