@@ -12,12 +12,10 @@ Partial Public Class ChecklistSave
         Dim _dynBLL As New DynBLL()
         Dim _dynDto As New DynDto()
 
-        Dim _genFun As New GenFunction
-
         Dim dtnew As DataTable
-        Dim dtn As DataTable
+        Dim dtPatient As DataTable
         dtnew = New DataTable
-        dtn = New DataTable
+        dtPatient = New DataTable
 
         Dim strValue As String = ""
         Dim cntrlID As String = ""
@@ -55,10 +53,10 @@ Partial Public Class ChecklistSave
                 _dynDto.FormCode = Request.QueryString("FormCode")
 
                 If Len(Request("IPNO")) > 0 Then
-                    dtn = _PatientBLL.GetPatientById(_dynDto.PatientNo, "IP", _dynDto.IpNo, IIf(Request("VisitNo") <> "", Request("VisitNo"), ""), Request("DoCode"))
+                    dtPatient = _PatientBLL.GetPatientById(_dynDto.PatientNo, "IP", _dynDto.IpNo, IIf(Request("VisitNo") <> "", Request("VisitNo"), ""), Request("DoCode"))
                 Else
 
-                    dtn = _PatientBLL.GetPatientById(_dynDto.PatientNo, "", "", IIf(Request("VisitNo") <> "", Request("VisitNo"), ""), Request("DoCode"))
+                    dtPatient = _PatientBLL.GetPatientById(_dynDto.PatientNo, "", "", IIf(Request("VisitNo") <> "", Request("VisitNo"), ""), Request("DoCode"))
                 End If
 
                 If Len(Request("Conn")) > 0 Then
@@ -79,14 +77,12 @@ Partial Public Class ChecklistSave
                         txtDate.Value = _genFun.GetDateString(dt.Rows(0)("ICD_ENTDATE"), "dd/MM/yyyy hh:mm:ss tt")
                     End If
                     If Len(Trim(lblReportTitle.InnerText)) > 0 AndAlso UCase(Trim(lblReportTitle.InnerText)) = "BLOOD BANK MONTHLY INPUTS" Then
-                        Dim IsScriptRun As GenFunction
-                        IsScriptRun = New GenFunction
-                        IsScriptRun.RunScript(Me, "$('.spnHSeperator').css('display','none');", True)
-                        IsScriptRun.RunScript(Me, "$('#spnHeader').css('display','none');", True)
-                        IsScriptRun.RunScript(Me, "$('.tblFormInner').parent().parent().css('display','none');", True)
-                        IsScriptRun.RunScript(Me, "window.parent.$('#CallingPageDiv').dialog('option', 'title', ' ');", True)
-                        IsScriptRun.RunScript(Me, " window.parent.$('.ui-dialog-titlebar').show();", True)
-                        IsScriptRun.RunScript(Me, " window.parent.$('.ui-dialog-titlebar').css({ 'height': '15px' });", True)
+                        _genFun.RunScript(Me, "$('.spnHSeperator').css('display','none');", True)
+                        _genFun.RunScript(Me, "$('#spnHeader').css('display','none');", True)
+                        _genFun.RunScript(Me, "$('.tblFormInner').parent().parent().css('display','none');", True)
+                        _genFun.RunScript(Me, "window.parent.$('#CallingPageDiv').dialog('option', 'title', ' ');", True)
+                        _genFun.RunScript(Me, " window.parent.$('.ui-dialog-titlebar').show();", True)
+                        _genFun.RunScript(Me, " window.parent.$('.ui-dialog-titlebar').css({ 'height': '15px' });", True)
                     End If
 
                 End If
@@ -296,17 +292,17 @@ Partial Public Class ChecklistSave
 
                     If Not IsDBNull(dt.Rows(i)("ckc_type")) Then
                         If dt.Rows(i)("ckc_type") = "O" Then
-                            strHTML = getCovertedData(strHTML, dtn)
+                            strHTML = getCovertedData(strHTML, dtPatient)
                             strHTML = cleanCovertedData(strHTML)
                         ElseIf dt.Rows(i)("ckc_type") = "I" Then
-                            strHTML = getCovertedDataIP(strHTML, dtn)
+                            strHTML = getCovertedDataIP(strHTML, dtPatient)
                             strHTML = cleanCovertedData(strHTML)
                         ElseIf dt.Rows(i)("ckc_type") = "B" Then
                             If Request("OPIP") = "OP" Then
-                                strHTML = getCovertedData(strHTML, dtn)
+                                strHTML = getCovertedData(strHTML, dtPatient)
                                 strHTML = cleanCovertedData(strHTML)
                             Else
-                                strHTML = getCovertedDataIP(strHTML, dtn)
+                                strHTML = getCovertedDataIP(strHTML, dtPatient)
                                 strHTML = cleanCovertedData(strHTML)
                             End If
 

@@ -58,8 +58,7 @@ Partial Public Class ChecklistSave
                 RunScript("$(document).ready(function() {    $('input, select,  textarea').attr('disabled','disabled'); });", False)
             End If
         Catch ex As Exception
-            Dim ObjGenFun As New GenFunction
-            ObjGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
